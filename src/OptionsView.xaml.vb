@@ -14,4 +14,12 @@ Public Class OptionsView
 
     End Sub
 
+    Private Sub TFSServerComboBox_SelectionChanged(ByVal sender As Object, ByVal e As Controls.SelectionChangedEventArgs)
+        CType(DataContext, OptionsViewModel).TFSServerSelectedCommand.Execute(Nothing)
+    End Sub
+
+    Private Sub ProjectComboBox_SelectionChanged(ByVal sender As Object, ByVal e As Controls.SelectionChangedEventArgs)
+        CType(DataContext, OptionsViewModel).TFSProjectSelectedCommand.Execute(Nothing)
+    End Sub
+
 End Class

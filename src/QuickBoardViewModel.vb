@@ -148,7 +148,7 @@ Public Class QuickBoardViewModel
 
     Public ReadOnly Property SBITest() As SprintModel.SummaryData
         Get
-            Return _sprintModel.SBISummary("Ready for Test")
+            Return _sprintModel.SBISummary("Ready For Test")
         End Get
     End Property
 

@@ -255,7 +255,7 @@ Public Class SprintModel
                 " AND ([System.WorkItemType]='Sprint') AND [System.IterationPath]=@iteration", queryContext)
 
         _sprintName = "UNKNOWN"
-        SprintName = Nothing
+        SprintStart = Nothing
         SprintEnd = Nothing
         ' If more than one Sprint item matches, the last one read sets the name and dates.
         For Each wi As WorkItem In wic

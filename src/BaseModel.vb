@@ -1,0 +1,6 @@
+''' <summary>
+''' Common base of the models.
+''' </summary>
+Public Class BaseModel
+
+End Class
