@@ -12,7 +12,7 @@ Public Class TFSServer
 
     Public Shared Function Projects(ByVal server As String) As List(Of String)
         Dim wis As New WorkItemStore(server)
-        Return (From project As Project In wis.Projects Select project.Name).ToList
+        Return (From teamProject As Project In wis.Projects Select teamProject.Name).ToList
     End Function
 
 End Class
