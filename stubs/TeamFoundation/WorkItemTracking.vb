@@ -92,24 +92,19 @@ Namespace Microsoft.TeamFoundation.WorkItemTracking.Client
         End Property
     End Class
 
+    ''' <summary>
+    ''' A project is the root of its iteration tree: its path and name are the project's name.
+    ''' </summary>
     Public Class Project
-        Private _name As String
-        Private _iterations As DataTable
+        Inherits Node
 
         Public Sub New(ByVal name As String, ByVal iterations As DataTable)
-            _name = name
-            _iterations = iterations
+            MyBase.New(name, iterations)
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return _name
-            End Get
-        End Property
 
         Public ReadOnly Property IterationRootNodes As NodeCollection
             Get
-                Return New NodeCollection(_name, _iterations)
+                Return ChildNodes
             End Get
         End Property
     End Class
