@@ -2,7 +2,7 @@ Imports System.Windows.Input
 
 ''' <summary>
 ''' Backs the options dialog. Its property setters write straight into My.Settings, and the values
-''' are persisted only when OK calls Save.
+''' are persisted only when OK calls Save. Closing the dialog any other way reloads the saved values.
 ''' </summary>
 Public Class OptionsViewModel
         Inherits BaseViewModel
@@ -190,6 +190,7 @@ Public Class OptionsViewModel
         _obView = New OptionsView()
         _obView.DataContext = Me
         _obView.ShowDialog()
+        If Not _result Then My.Settings.Reload()
     End Sub
 
     Private Sub OnTFSServerSelected(ByVal e As Object)

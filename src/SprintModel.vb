@@ -115,15 +115,15 @@ Public Class SprintModel
     End Property
 
     ''' <summary>
-    ''' Days from today to the sprint end, counting both days. DateDiff counts calendar-day
-    ''' boundaries, so the end day itself needs the +1. If today is the 10th and the sprint ends on
+    ''' Days from today to the sprint end, counting both days. DateDiff counts whole days between
+    ''' midnights, so the end day itself needs the +1. If today is the 10th and the sprint ends on
     ''' the 12th, the result is 2 + 1 = 3. On the last day it is 1. After the end it is 0 or
     ''' negative.
     ''' </summary>
     Public ReadOnly Property DaysRemainingInSprint As Long
         Get
             If _sprintEnd.HasValue AndAlso _sprintEnd.HasValue Then
-                Return DateDiff(DateInterval.Day, Now, _sprintEnd.Value) + 1
+                Return DateDiff(DateInterval.Day, Today, _sprintEnd.Value.Date) + 1
             Else
                 ' -999 means no end date is known, because no matching sprint work item was found.
                 Return -999
