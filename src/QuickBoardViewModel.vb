@@ -49,8 +49,6 @@ Public Class QuickBoardViewModel
 
     Public ReadOnly Property WindowTitle() As String
         Get
-            Dim curAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-
             Return "Scrum for Team System QuickBoard (" & VersionModel.AssemblyVersion & " - " & VersionModel.AssemblyLastWriteDate.ToString("MM/dd/yyyy") & ")"
         End Get
     End Property
