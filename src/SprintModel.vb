@@ -31,9 +31,9 @@ Public Class SprintModel
     Private _sbiSummary As Dictionary(Of String, SummaryData)
     Private _pbiSummary As Dictionary(Of String, SummaryData)
 
-    Public Sub New(ByVal tfsServerName As String, ByVal tfsReportServerAddress As String, ByVal tfsReportURL As String, ByVal teamProjectName As String, ByVal sprintInteration As String)
+    Public Sub New(ByVal tfsServerName As String, ByVal tfsReportServerAddress As String, ByVal tfsReportURL As String, ByVal teamProjectName As String, ByVal sprintIteration As String)
         _tfsServerName = tfsServerName
-        _tfsIteration = sprintInteration
+        _tfsIteration = sprintIteration
         _tfsReportServerAddress = tfsReportServerAddress
         _tfsReportURL = tfsReportURL
         _teamProjectName = teamProjectName
