@@ -122,7 +122,7 @@ Public Class SprintModel
     ''' </summary>
     Public ReadOnly Property DaysRemainingInSprint As Long
         Get
-            If _sprintEnd.HasValue AndAlso _sprintEnd.HasValue Then
+            If _sprintEnd.HasValue Then
                 Return DateDiff(DateInterval.Day, Today, _sprintEnd.Value.Date) + 1
             Else
                 ' -999 means no end date is known, because no matching sprint work item was found.
@@ -309,7 +309,7 @@ Public Class SprintModel
                     user.readyForTestCount += 1
                     user.readyForTestHours += CDbl(wi.Fields("Conchango.TeamSystem.Scrum.WorkRemaining").Value)
                 Case "Not Done"
-                    user.notDoneCount += +1
+                    user.notDoneCount += 1
                     user.notDoneHours += CDbl(wi.Fields("Conchango.TeamSystem.Scrum.WorkRemaining").Value)
             End Select
 
