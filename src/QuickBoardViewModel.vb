@@ -170,9 +170,7 @@ Public Class QuickBoardViewModel
             ' Created once and cached, so every binding and caller shares the same command
             ' instance.
             If _optionsCommand Is Nothing Then
-                Dim executeMethod As Action(Of Object)
-                executeMethod = AddressOf OnOptions
-                _optionsCommand = New RelayCommand(executeMethod)
+                _optionsCommand = New RelayCommand(AddressOf OnOptions)
             End If
 
             Return _optionsCommand
@@ -182,9 +180,7 @@ Public Class QuickBoardViewModel
     Public ReadOnly Property RefreshCommand() As ICommand
         Get
             If _refreshCommand Is Nothing Then
-                Dim executeMethod As Action(Of Object)
-                executeMethod = AddressOf OnRefreshData
-                _refreshCommand = New RelayCommand(executeMethod)
+                _refreshCommand = New RelayCommand(AddressOf OnRefreshData)
             End If
 
             Return _refreshCommand
